@@ -26,8 +26,8 @@ namespace WindowsFormsApplication5
         string SCL = "";
         public string SCLX = "";
         string UPDPATH = "";
-        string SVR0 = "https://www.dist-primary.example/files/";
-        string SVR1 = "https://www.dist-mirror.example/files/";
+        string SVR0 = System.Configuration.ConfigurationManager.AppSettings["SVR0"];
+        string SVR1 = System.Configuration.ConfigurationManager.AppSettings["SVR1"];
         string UPDLINE = "";
         string SICODE = "";
         string NTF = "";
@@ -507,7 +507,7 @@ namespace WindowsFormsApplication5
                             // downloaded file is removed.
                             if (v1 < v2)
                             {
-                                Form0_Sub1 Form0_Sub1x = new Form0_Sub1(this);
+                                Form0_Sub2 Form0_Sub1x = new Form0_Sub2(this);
                                 Form0_Sub1x.Owner = this;
                                 // The dialog receives three base URLs: the update line folder, the
                                 // product folder, and the server root.
@@ -671,7 +671,7 @@ namespace WindowsFormsApplication5
                                     int v2 = int.Parse(MV2);
                                     if (v1 < v2)
                                     {
-                                        Form0_Sub1 Form0_Sub1x = new Form0_Sub1(this);
+                                        Form0_Sub2 Form0_Sub1x = new Form0_Sub2(this);
                                         Form0_Sub1x.Owner = this;
                                         Form0_Sub1x.textBox1.Text = UPDPATH + "/" + vname + SICODE + "/" + UPDLINE + "/";
                                         Form0_Sub1x.textBox2.Text = UPDPATH + "/" + vname + SICODE + "/";
@@ -738,7 +738,7 @@ namespace WindowsFormsApplication5
         //システムアップデートボタン押下処理
         private void button3_Click(object sender, EventArgs e)
         {
-            Form5 Form5x = new Form5(this);
+            Form0_Sub2 Form5x = new Form0_Sub2(this);
             Form5x.Owner = this;
             Form5x.textBox1.Text = UPDPATH + "/" + vname + SICODE + "/" + UPDLINE + "/";
             Form5x.textBox2.Text = UPDPATH + "/" + vname + SICODE + "/";
