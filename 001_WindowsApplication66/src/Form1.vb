@@ -12,8 +12,8 @@ Public Class Form1
     Dim UPDPATH As String = ""
 
     '2018_1_18 Update SVR BEGIN
-    Dim SVR0 As String = "https://www.dist-primary.example/files/"
-    Dim SVR1 As String = "https://www.dist-mirror.example/files/"
+    Dim SVR0 As String = System.Configuration.ConfigurationManager.AppSettings("SVR0")
+    Dim SVR1 As String = System.Configuration.ConfigurationManager.AppSettings("SVR1")
     '2018_1_18 Update SVR END
     Dim ZRSgrouplist As String = ""
     Dim nameZ As String = "ZETA STYLE"

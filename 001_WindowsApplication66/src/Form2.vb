@@ -1,0 +1,4 @@
+'ZRS ブランド表示
+Public Class Form2
+
+End Class
