@@ -434,10 +434,10 @@ Public Class Form1
                             ZRSgrouplist = "[LIST]" + Environment.NewLine + "0001=" + nameR + Environment.NewLine + "0002=" + nameS
 
                             '建物def
-                            My.Computer.FileSystem.CopyDirectory(DRV + ":\DTS-CAD\MASTER\建物def_zr", DRV + ":\DTS-CAD\MASTER\建物def", True)
+                            My.Computer.FileSystem.CopyDirectory(DRV + ":\DTS-CAD\MASTER\建物def_rs", DRV + ":\DTS-CAD\MASTER\建物def", True)
 
                             'template
-                            My.Computer.FileSystem.CopyDirectory(DRV + ":\DTS-CAD\MASTER\template_zr", DRV + ":\DTS-CAD\MASTER\template", True)
+                            My.Computer.FileSystem.CopyDirectory(DRV + ":\DTS-CAD\MASTER\template_rs", DRV + ":\DTS-CAD\MASTER\template", True)
 
                             nextForm.Label3.Text = "ZETA STYLE  ×"
                             nextForm.Label4.Text = "RHO HOUSING  ○"
