@@ -23,11 +23,11 @@ find . -mindepth 1 | sort | while read -r p; do
         case "/$rel" in */建物def*|*/template*|*/Manuals|*/obsolete_dir|/DTS-CAD-VRay) cp -r "$p/." "$D/$win/" ;; esac
     else
         cp -p "$p" "$D/$win"
-        case "$rel" in *.exe) mkdir -p "/$(dirname "$rel")" && cp -p "$p" "/$rel" ;; esac
+        case "$rel" in *.exe) mkdir -p "/$(dirname "$rel")" && { cmp -s "$p" "/$rel" || cp -p "$p" "/$rel"; } ;; esac
     fi
 done
-# working folder of the master decrypt tool, named as the launcher gives it
-mkdir "$D/C:\\DTS-CAD\\MASTER\\"
+# working folder of the master decrypt tool: Mono turns the launcher's C:\DTS-CAD\MASTER\ into this path
+mkdir -p "$D/C:/DTS-CAD/MASTER\\"
 for app in "$top/002_WindowsFormsApplication5/src/bin/Debug/net48/MainApp" "$top/001_WindowsApplication66/src/bin/Debug/net48/ExtendedApp"; do
     name=$(basename "$app")
     cp "$app.exe" "$D/C:\\DTS-CAD\\INTGR\\Bin\\$name.exe"
@@ -35,4 +35,6 @@ for app in "$top/002_WindowsFormsApplication5/src/bin/Debug/net48/MainApp" "$top
     cp "$(dirname "$app")"/*.dll "$D/"
 done
 mkdir -p /DTS-CAD/INTGR/Bin
-cp "$D/C:\\DTS-CAD\\INTGR\\Bin\\ExtendedApp.exe" /DTS-CAD/INTGR/Bin/ExtendedApp.exe
+# Mono looks a folder handed to Process.Start up here too, and runs what it finds: the shell's stand-in
+cmp -s "$here/bin/xdg-open" /DTS-CAD/INTGR/Manuals || cp -p "$here/bin/xdg-open" /DTS-CAD/INTGR/Manuals
+cmp -s "$D/C:\\DTS-CAD\\INTGR\\Bin\\ExtendedApp.exe" /DTS-CAD/INTGR/Bin/ExtendedApp.exe || cp "$D/C:\\DTS-CAD\\INTGR\\Bin\\ExtendedApp.exe" /DTS-CAD/INTGR/Bin/ExtendedApp.exe
