@@ -334,8 +334,8 @@ namespace MainApp.Tests
                 d.Click("起　動");
                 d.Until(() => d.Records.Contains("dcad.exe"), 20);
                 d.WriteServer("16STD/R1/vertxt.dat", "1001");
-                // the balloon's window is named with its text, whose first line is this
-                d.Window("システムの更新準備が出来ました。", 330);
+                // the balloon's window is named with its text, its lines joined
+                d.Window("システムの更新準備が出来ました。終了時に最新のシステムへの更新が行えます。", 330);
                 Assert.False(d.Exists(@"C:\DTS-CAD\INTGR\Update\vertxt_n.dat"));
             }
         }
