@@ -59,6 +59,7 @@ namespace MainApp.Tests
                 Open(d);
                 Assert.True(d.Shows("Rel.1.2345_UPC"));
                 Assert.True(d.Shows("Σ-MASTER Ver.16 Rel.10.00_ZRS"));
+                d.Window("ZenreLor 保守契約有効期限が過ぎています。");
                 Assert.Equal("dChipDataOut.exe\n", d.Records);
                 Assert.Contains("GET //ALL/MTN/chiplist.wihk", d.ServerLog);
                 Assert.Equal("0", Trimmed(d, @"C:\DTS-CAD\INTGR\Config\update.dat"));
@@ -143,7 +144,7 @@ namespace MainApp.Tests
             using (var d = new Drive())
             {
                 Open(d, "upd3850");
-                Assert.True(d.Shows("Rel.1.2345_UPC"));
+                d.Window("システムの更新プロセスで不具合が発生しました。");
                 Assert.Equal("", d.Records);
                 Assert.DoesNotContain("chiplist", d.ServerLog);
                 Assert.DoesNotContain("vertxt", d.ServerLog);
