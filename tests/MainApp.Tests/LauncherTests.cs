@@ -193,6 +193,28 @@ namespace MainApp.Tests
         }
 
         [Fact]
+        public void UpdateAfterASessionEndsWithAMessage()
+        {
+            using (var d = new Drive())
+            {
+                ValidChip(d);
+                d.WriteServer("16ZRS/R1/vertxt.dat", "1000");
+                var p = Open(d);
+                d.WriteServer("16ZRS/R1/vertxt.dat", "1001");
+                d.Click("起　動");
+                d.Window("ZETA STYLE  ×");
+                d.Click("OK");
+                d.Window(Title);
+                d.Click("OK");
+                d.Window(Title + " - 情報", 60);
+                Assert.Equal("1001", d.Read(@"C:\DTS-CAD\INTGR\Update\vertxt.dat"));
+                d.Click("OK");
+                Assert.True(p.WaitForExit(20000));
+                Assert.DoesNotContain("ActivationApp", d.Records);
+            }
+        }
+
+        [Fact]
         public void LogoWithCtrlShiftRevealsTheMasterDecrypt()
         {
             using (var d = new Drive())
