@@ -1,8 +1,6 @@
 using System;
 using System.Diagnostics;
 using System.IO;
-using System.Net;
-using System.Net.Sockets;
 using System.Text;
 using System.Threading;
 
@@ -17,7 +15,6 @@ namespace Harness
     {
         public static readonly string Stubs = FindStubs();
         public readonly string Folder, Root, Server;
-        readonly int port;
         string display;
         readonly System.Collections.Generic.List<Process> started = new System.Collections.Generic.List<Process>();
 
@@ -28,17 +25,13 @@ namespace Harness
             Server = Path.Combine(Folder, "server");
             Directory.CreateDirectory(Folder);
             Run("cp", "-r", Path.Combine(Stubs, "server"), Server);
-            var l = new TcpListener(IPAddress.Loopback, 0);
-            l.Start();
-            port = ((IPEndPoint)l.LocalEndpoint).Port;
-            l.Stop();
-            string url = "http://127.0.0.1:" + port + "/";
+            // the server takes a free port itself and names it, so that tests running at once never share one
+            string serving = Spawn("sh", Quote("-c", "exec python3 -u -m http.server 0 --bind 127.0.0.1 2> ../server.log"), Server, true).StandardOutput.ReadLine();
+            string url = "http://127.0.0.1:" + serving.Split(' ')[5] + "/";
             Run("sh", Path.Combine(Stubs, "layout.sh"), Root, svr0 ?? url, url);
             foreach (var app in new[] { "MainApp.exe", "ExtendedApp.exe" })
                 File.Copy(Entry(@"C:\DTS-CAD\INTGR\Bin\" + app), Path.Combine(Server, "ALL", app), true);
-            Spawn("sh", Quote("-c", "exec python3 -m http.server " + port + " --bind 127.0.0.1 2> ../server.log"), Server);
             display = ":" + Spawn("Xvfb", "-displayfd 1 -screen 0 1280x1024x24 -nolisten tcp", null, true).StandardOutput.ReadLine();
-            Until(() => { try { new TcpClient("127.0.0.1", port).Close(); return true; } catch (SocketException) { return false; } }, 10);
         }
 
         /// <summary>The entry that Mono opens for a Windows path from the drive folder.</summary>
@@ -59,7 +52,7 @@ namespace Harness
         /// <summary>Starts a program from the drive's INTGR\Bin as its callers do.</summary>
         public Process Launch(string app, string arg = "")
         {
-            return Spawn("mono", Quote("C:\\DTS-CAD\\INTGR\\Bin\\" + app + ".exe") + (arg == "" ? "" : " " + Quote(arg)), Root);
+            return Spawn("sh", Quote("-c", "exec mono \"$0\" $1 > ../" + app + ".log 2>&1", "C:\\DTS-CAD\\INTGR\\Bin\\" + app + ".exe", arg), Root);
         }
 
         /// <summary>The id of the visible window named exactly <paramref name="name"/>, waited for.</summary>
