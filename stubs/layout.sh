@@ -3,13 +3,15 @@
 # Windows path from that working folder: each entry named with its whole path (C:\DTS-CAD\bin\...),
 # while a folder the programs copy, move or open whole keeps ordinary contents inside. Installs the
 # stand-in programs where Mono runs them (/DTS-CAD/...), puts both built programs in INTGR\Bin and
-# points their server setting at $2 (SVR0) and $3 (SVR1), by default http://127.0.0.1:8765/.
+# points their server setting at $2 (SVR0) and $3 (SVR1), by default http://127.0.0.1:8765/. Copies
+# them into the server tree $4 (default stubs/server) as the update downloads them from ALL/.
 set -e
 here=$(cd "$(dirname "$0")" && pwd)
 top=$(dirname "$here")
 D=$1
 SVR0=${2:-http://127.0.0.1:8765/}
 SVR1=${3:-$SVR0}
+SERVER=${4:-$here/server}
 USERC=${USER:-$(id -un)}
 rm -rf "$D"
 mkdir -p "$D"
@@ -31,6 +33,7 @@ mkdir -p "$D/C:/DTS-CAD/MASTER\\"
 for app in "$top/002_WindowsFormsApplication5/src/bin/Debug/net48/MainApp" "$top/001_WindowsApplication66/src/bin/Debug/net48/ExtendedApp"; do
     name=$(basename "$app")
     cp "$app.exe" "$D/C:\\DTS-CAD\\INTGR\\Bin\\$name.exe"
+    cp "$app.exe" "$SERVER/ALL/$name.exe"
     sed "s|https://www.dist-primary.example/files/|$SVR0|; s|https://www.dist-mirror.example/files/|$SVR1|" "$app.exe.config" > "$D/C:\\DTS-CAD\\INTGR\\Bin\\$name.exe.config"
     cp "$(dirname "$app")"/*.dll "$D/"
 done

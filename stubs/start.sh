@@ -13,7 +13,6 @@ PORT=${PORT:-8765}
 DRIVE=${DRIVE:-/tmp/dts-drive}
 [ -f "$top/002_WindowsFormsApplication5/src/bin/Debug/net48/MainApp.exe" ] && [ -f "$top/001_WindowsApplication66/src/bin/Debug/net48/ExtendedApp.exe" ] || dotnet build "$top/DTS-CAD.sln"
 "$here/layout.sh" "$DRIVE" "http://127.0.0.1:$PORT/"
-for app in MainApp ExtendedApp; do cp "$DRIVE/C:\\DTS-CAD\\INTGR\\Bin\\$app.exe" "$here/server/ALL/$app.exe"; done
 python3 -m http.server "$PORT" --bind 127.0.0.1 --directory "$here/server" 2> "$DRIVE/server.log" &
 server=$!
 trap 'kill $server' EXIT

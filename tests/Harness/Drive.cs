@@ -28,9 +28,7 @@ namespace Harness
             // the server takes a free port itself and names it, so that tests running at once never share one
             string serving = Spawn("sh", Quote("-c", "exec python3 -u -m http.server 0 --bind 127.0.0.1 2> ../server.log"), Server, true).StandardOutput.ReadLine();
             string url = "http://127.0.0.1:" + serving.Split(' ')[5] + "/";
-            Run("sh", Path.Combine(Stubs, "layout.sh"), Root, svr0 ?? url, url);
-            foreach (var app in new[] { "MainApp.exe", "ExtendedApp.exe" })
-                File.Copy(Entry(@"C:\DTS-CAD\INTGR\Bin\" + app), Path.Combine(Server, "ALL", app), true);
+            Run("sh", Path.Combine(Stubs, "layout.sh"), Root, svr0 ?? url, url, Server);
             display = ":" + Spawn("Xvfb", "-displayfd 1 -screen 0 1280x1024x24 -nolisten tcp", null, true).StandardOutput.ReadLine();
         }
 
