@@ -137,14 +137,18 @@ namespace WindowsFormsApplication5
 
                     // 不要なシステム構成ファイルの削除
 
-                    this.Label1.Text = "不要なシステム構成ファイルを削除しています。";
-                    this.Label2.Text = "1 Process  /  5 Process";
+                    this.Invoke((MethodInvoker)delegate {
+                        this.Label1.Text = "不要なシステム構成ファイルを削除しています。";
+                        this.Label2.Text = "1 Process  /  5 Process";
+                    });
 
                     for (int i = 0; i <= 20; i++)
                     {
-                        ProgressBar1.Value = i;
-                        ProgressBar1.Refresh();
-                        this.Label4.Text = i + " %";
+                        this.Invoke((MethodInvoker)delegate {
+                            ProgressBar1.Value = i;
+                            ProgressBar1.Refresh();
+                            this.Label4.Text = i + " %";
+                        });
                         System.Threading.Thread.Sleep(10);
                     }
 
@@ -166,7 +170,9 @@ namespace WindowsFormsApplication5
                         sr1.Close();
 
                         //表示
-                        richTextBox1.Text = stCSVData1;
+                        this.Invoke((MethodInvoker)delegate {
+                            richTextBox1.Text = stCSVData1;
+                        });
                         //処理回数
                         int NC1 = int.Parse(richTextBox1.Lines.Length.ToString());
                         for (int i1 = 0; i1 <= NC1 - 1; i1++)
@@ -182,14 +188,18 @@ namespace WindowsFormsApplication5
                         }
                     }
 
-                    this.Label1.Text = "不要なシステム構成ディレクトリを削除しています。";
-                    this.Label2.Text = "2 Process  /  5 Process";
+                    this.Invoke((MethodInvoker)delegate {
+                        this.Label1.Text = "不要なシステム構成ディレクトリを削除しています。";
+                        this.Label2.Text = "2 Process  /  5 Process";
+                    });
 
                     for (int i = 21; i <= 40; i++)
                     {
-                        ProgressBar1.Value = i;
-                        ProgressBar1.Refresh();
-                        this.Label4.Text = i + " %";
+                        this.Invoke((MethodInvoker)delegate {
+                            ProgressBar1.Value = i;
+                            ProgressBar1.Refresh();
+                            this.Label4.Text = i + " %";
+                        });
                         System.Threading.Thread.Sleep(10);
                     }
 
@@ -211,7 +221,9 @@ namespace WindowsFormsApplication5
                         sr3.Close();
 
                         //表示
-                        richTextBox3.Text = stCSVData3;
+                        this.Invoke((MethodInvoker)delegate {
+                            richTextBox3.Text = stCSVData3;
+                        });
                         //処理回数
                         int NC3 = int.Parse(richTextBox3.Lines.Length.ToString());
                         for (int i3 = 0; i3 <= NC3 - 1; i3++)
@@ -229,14 +241,18 @@ namespace WindowsFormsApplication5
                         }
                     }
 
-                    this.Label1.Text = "更新差分圧縮ファイルを展開しています。";
-                    this.Label2.Text = "3 Process  /  5 Process";
+                    this.Invoke((MethodInvoker)delegate {
+                        this.Label1.Text = "更新差分圧縮ファイルを展開しています。";
+                        this.Label2.Text = "3 Process  /  5 Process";
+                    });
 
                     for (int i = 41; i <= 50; i++)
                     {
-                        ProgressBar1.Value = i;
-                        ProgressBar1.Refresh();
-                        this.Label4.Text = i + " %";
+                        this.Invoke((MethodInvoker)delegate {
+                            ProgressBar1.Value = i;
+                            ProgressBar1.Refresh();
+                            this.Label4.Text = i + " %";
+                        });
                         System.Threading.Thread.Sleep(10);
                     }
 
@@ -317,24 +333,32 @@ namespace WindowsFormsApplication5
                         f0m.MethodErrorLOGSave(exc.StackTrace + " - " + exc.Message);
                     }
 
-                    this.Label2.Text = "3 Process  /  5 Process";
+                    this.Invoke((MethodInvoker)delegate {
+                        this.Label2.Text = "3 Process  /  5 Process";
+                    });
 
                     for (int i = 51; i <= 60; i++)
                     {
-                        ProgressBar1.Value = i;
-                        ProgressBar1.Refresh();
-                        this.Label4.Text = i + " %";
+                        this.Invoke((MethodInvoker)delegate {
+                            ProgressBar1.Value = i;
+                            ProgressBar1.Refresh();
+                            this.Label4.Text = i + " %";
+                        });
                         System.Threading.Thread.Sleep(10);
                     }
 
-                    this.Label1.Text = "不要なシステム構成ファイルを削除しています。";
-                    this.Label2.Text = "4 Process  /  5 Process";
+                    this.Invoke((MethodInvoker)delegate {
+                        this.Label1.Text = "不要なシステム構成ファイルを削除しています。";
+                        this.Label2.Text = "4 Process  /  5 Process";
+                    });
 
                     for (int i = 61; i <= 80; i++)
                     {
-                        ProgressBar1.Value = i;
-                        ProgressBar1.Refresh();
-                        this.Label4.Text = i + " %";
+                        this.Invoke((MethodInvoker)delegate {
+                            ProgressBar1.Value = i;
+                            ProgressBar1.Refresh();
+                            this.Label4.Text = i + " %";
+                        });
                         System.Threading.Thread.Sleep(10);
                     }
 
@@ -356,7 +380,9 @@ namespace WindowsFormsApplication5
                         sr2.Close();
 
                         //表示
-                        richTextBox2.Text = stCSVData2;
+                        this.Invoke((MethodInvoker)delegate {
+                            richTextBox2.Text = stCSVData2;
+                        });
                         //処理回数
                         int NC2 = int.Parse(richTextBox2.Lines.Length.ToString());
                         for (int i2 = 0; i2 <= NC2 - 1; i2++)
@@ -372,14 +398,18 @@ namespace WindowsFormsApplication5
                         }
                     }
 
-                    this.Label1.Text = "不要なシステム構成ディレクトリを削除しています。";
-                    this.Label2.Text = "5 Process  /  5 Process";
+                    this.Invoke((MethodInvoker)delegate {
+                        this.Label1.Text = "不要なシステム構成ディレクトリを削除しています。";
+                        this.Label2.Text = "5 Process  /  5 Process";
+                    });
 
                     for (int i = 81; i <= 100; i++)
                     {
-                        ProgressBar1.Value = i;
-                        ProgressBar1.Refresh();
-                        this.Label4.Text = i + " %";
+                        this.Invoke((MethodInvoker)delegate {
+                            ProgressBar1.Value = i;
+                            ProgressBar1.Refresh();
+                            this.Label4.Text = i + " %";
+                        });
                         System.Threading.Thread.Sleep(10);
                     }
 
@@ -401,7 +431,9 @@ namespace WindowsFormsApplication5
                         sr4.Close();
 
                         //表示
-                        richTextBox4.Text = stCSVData4;
+                        this.Invoke((MethodInvoker)delegate {
+                            richTextBox4.Text = stCSVData4;
+                        });
                         //処理回数
                         int NC4 = int.Parse(richTextBox4.Lines.Length.ToString());
                         for (int i4 = 0; i4 <= NC4 - 1; i4++)
@@ -421,9 +453,11 @@ namespace WindowsFormsApplication5
 
                     System.Threading.Thread.Sleep(1000);
 
-                    this.Label1.Text = "システムの更新プロセスが完了しました。";
-                    this.Label2.Text = "Completed";
-                    this.Label4.Text = "Completed";
+                    this.Invoke((MethodInvoker)delegate {
+                        this.Label1.Text = "システムの更新プロセスが完了しました。";
+                        this.Label2.Text = "Completed";
+                        this.Label4.Text = "Completed";
+                    });
 
                     //拡張データモジュールを起動する
                     System.Diagnostics.Process p2 = System.Diagnostics.Process.Start(DRV + @":\DTS-CAD\INTGR\Bin\ExtendedApp.exe", "eoglanz3851");

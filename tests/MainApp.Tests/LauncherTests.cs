@@ -2,7 +2,8 @@ using System.Linq;
 using Harness;
 using Xunit;
 
-// The launcher refuses a second copy of itself (its multi-start check): its tests run one at a time.
+// The launcher tests run one at a time, each on its own drive, server and display. Under Mono the launcher's
+// multi-start check does not refuse a second copy: Mono names every other Mono process mono-sgen, so the check finds only the launcher itself.
 [assembly: CollectionBehavior(DisableTestParallelization = true)]
 
 namespace MainApp.Tests
