@@ -9,10 +9,14 @@ namespace WindowsFormsApplication5
         private Form0_Main f0m;
         private System.Windows.Forms.Button button1;
 
-        public Form2(Form0_Main f)
+        //OKボタンだけの案内画面（Form3, Form6 も使う）
+        protected Form2()
         {
             InitializeComponent();
+        }
 
+        public Form2(Form0_Main f) : this()
+        {
             //親フォーム
             f0m = f;
             this.Text = f0m.Text;
