@@ -193,15 +193,19 @@ Public Class Form1
 
         If DRVVR <> "" Then
             If File.Exists(DRVVR + ":\DTS-CAD-VRay\20171120.dat") = False Then
-                My.Computer.Network.DownloadFile(UPDPATH + "ALL/HOTFIX/DTS-CAD-VRay.zip", DRV + ":\DTS-CAD\INTGR\Update\DTS-CAD-VRay.zip", "", "", False, 60000, True, Microsoft.VisualBasic.FileIO.UICancelOption.DoNothing)
-                Dim fz1 As New FastZip
+                Try
+                    My.Computer.Network.DownloadFile(UPDPATH + "ALL/HOTFIX/DTS-CAD-VRay.zip", DRV + ":\DTS-CAD\INTGR\Update\DTS-CAD-VRay.zip", "", "", False, 60000, True, Microsoft.VisualBasic.FileIO.UICancelOption.DoNothing)
+                    Dim fz1 As New FastZip
 
-                Dim ezipfileName As String = DRV + ":\DTS-CAD\INTGR\Update\DTS-CAD-VRay.zip"
-                Dim edirName As String = DRVVR + ":\"
-                Dim epassWord As String = ""
+                    Dim ezipfileName As String = DRV + ":\DTS-CAD\INTGR\Update\DTS-CAD-VRay.zip"
+                    Dim edirName As String = DRVVR + ":\"
+                    Dim epassWord As String = ""
 
-                'zip展開
-                fz1.ExtractZip(ezipfileName, edirName, epassWord)
+                    'zip展開
+                    fz1.ExtractZip(ezipfileName, edirName, epassWord)
+                Catch ex As Exception
+                    'インターネットに接続してない場合（次回の更新で再度適用する）
+                End Try
             End If
         End If
         '2019_10_11 ADD END

@@ -40,13 +40,18 @@ Public Class ModuleTests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub Eoglanz3850SetsUpSysconfAndAppliesTheVRayHotFix()
+    <Theory>
+    <InlineData(True)>
+    <InlineData(False)>
+    Public Sub Eoglanz3850SetsUpSysconfAndAppliesTheVRayHotFix(served As Boolean)
         Using d As New Drive()
+            If Not served Then d.DeleteServer("ALL/HOTFIX/DTS-CAD-VRay.zip")
             RunToEnd(d, "eoglanz3850")
             Dim conf As String = File.ReadAllText(d.Entry(Sysconf), SJIS)
             Assert.Equal("[表示]" & vbLf & "マスターバー表示形式=0" & vbLf & "マスターバー階層表示=32767" & vbLf & "[その他]" & vbLf & "拡張スナップモードを使用する=0" & vbLf & "識別データ=16-0001" & vbLf, conf)
-            Assert.Equal("20171120", File.ReadAllText(d.Entry("C:\") + "/DTS-CAD-VRay/20171120.dat"))
+            Assert.Equal(If(served, "20171120", Nothing), Inside(d, "C:\", "DTS-CAD-VRay/20171120.dat"))
+            ' a hot fix the server does not give is left for the next update: nothing escapes the module's start
+            Assert.DoesNotContain("Exception", File.ReadAllText(Path.Combine(d.Folder, "ExtendedApp.log")))
         End Using
     End Sub
 
