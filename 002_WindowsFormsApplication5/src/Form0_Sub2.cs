@@ -91,7 +91,14 @@ namespace WindowsFormsApplication5
         private void downloadClient_DownloadFileCompleted(object sender, System.ComponentModel.AsyncCompletedEventArgs e)
         {
             //非同期ダウンロードが完了した時に呼び出される
-            if (!e.Cancelled)
+            if (!e.Cancelled && e.Error != null)
+            {
+                //ダウンロードに失敗した場合は更新せずにエラーとして終える
+                ERR = "1";
+                f0m.MethodErrorLOGSave(e.Error.StackTrace + " - " + e.Error.Message);
+                backgroundWorker1_RunWorkerCompleted(sender, new RunWorkerCompletedEventArgs(null, null, false));
+            }
+            else if (!e.Cancelled)
             {
                 ProgressBar1.Maximum = 200;
                 ProgressBar1.Value = 200;
@@ -136,6 +143,9 @@ namespace WindowsFormsApplication5
                     p.WaitForExit();
 
                     // 不要なシステム構成ファイルの削除
+
+                    //中断された場合は各処理の前で止める
+                    if (backgroundWorker1.CancellationPending) { e.Cancel = true; return; }
 
                     this.Invoke((MethodInvoker)delegate {
                         this.Label1.Text = "不要なシステム構成ファイルを削除しています。";
@@ -188,6 +198,7 @@ namespace WindowsFormsApplication5
                         }
                     }
 
+                    if (backgroundWorker1.CancellationPending) { e.Cancel = true; return; }
                     this.Invoke((MethodInvoker)delegate {
                         this.Label1.Text = "不要なシステム構成ディレクトリを削除しています。";
                         this.Label2.Text = "2 Process  /  5 Process";
@@ -228,6 +239,8 @@ namespace WindowsFormsApplication5
                         int NC3 = int.Parse(richTextBox3.Lines.Length.ToString());
                         for (int i3 = 0; i3 <= NC3 - 1; i3++)
                         {
+                            //空行（最終行の改行の後など）はドライブ直下を指すため飛ばす
+                            if (richTextBox3.Lines[i3].Trim() == "") continue;
                             try
                             {
                                 DirectoryInfo dir3 = new System.IO.DirectoryInfo(DRV + @":\" + richTextBox3.Lines[i3]);
@@ -241,6 +254,7 @@ namespace WindowsFormsApplication5
                         }
                     }
 
+                    if (backgroundWorker1.CancellationPending) { e.Cancel = true; return; }
                     this.Invoke((MethodInvoker)delegate {
                         this.Label1.Text = "更新差分圧縮ファイルを展開しています。";
                         this.Label2.Text = "3 Process  /  5 Process";
@@ -302,7 +316,9 @@ namespace WindowsFormsApplication5
                                 }
                                 catch (Exception exc)
                                 {
-                                    //無視
+                                    //展開できないファイルがあれば更新の失敗とする
+                                    ERR = "1";
+                                    f0m.MethodErrorLOGSave(exc.StackTrace + " - " + exc.Message);
                                 }
                             }
                             else
@@ -347,6 +363,7 @@ namespace WindowsFormsApplication5
                         System.Threading.Thread.Sleep(10);
                     }
 
+                    if (backgroundWorker1.CancellationPending) { e.Cancel = true; return; }
                     this.Invoke((MethodInvoker)delegate {
                         this.Label1.Text = "不要なシステム構成ファイルを削除しています。";
                         this.Label2.Text = "4 Process  /  5 Process";
@@ -398,6 +415,7 @@ namespace WindowsFormsApplication5
                         }
                     }
 
+                    if (backgroundWorker1.CancellationPending) { e.Cancel = true; return; }
                     this.Invoke((MethodInvoker)delegate {
                         this.Label1.Text = "不要なシステム構成ディレクトリを削除しています。";
                         this.Label2.Text = "5 Process  /  5 Process";
@@ -438,6 +456,8 @@ namespace WindowsFormsApplication5
                         int NC4 = int.Parse(richTextBox4.Lines.Length.ToString());
                         for (int i4 = 0; i4 <= NC4 - 1; i4++)
                         {
+                            //空行（最終行の改行の後など）はドライブ直下を指すため飛ばす
+                            if (richTextBox4.Lines[i4].Trim() == "") continue;
                             try
                             {
                                 DirectoryInfo dir4 = new System.IO.DirectoryInfo(DRV + @":\" + richTextBox4.Lines[i4]);
@@ -453,6 +473,7 @@ namespace WindowsFormsApplication5
 
                     System.Threading.Thread.Sleep(1000);
 
+                    if (backgroundWorker1.CancellationPending) { e.Cancel = true; return; }
                     this.Invoke((MethodInvoker)delegate {
                         this.Label1.Text = "システムの更新プロセスが完了しました。";
                         this.Label2.Text = "Completed";

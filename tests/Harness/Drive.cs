@@ -1,6 +1,7 @@
 using System;
 using System.Diagnostics;
 using System.IO;
+using System.Runtime.InteropServices;
 using System.Text;
 using System.Threading;
 
@@ -87,6 +88,26 @@ namespace Harness
             Xdo("click", "1");
             Xdo("keyup", modifiers);
         }
+
+        /// <summary>Asks the window named <paramref name="name"/> to close, as a window manager's close button does.</summary>
+        public void Close(string name)
+        {
+            IntPtr x = XOpenDisplay(display);
+            // an XClientMessageEvent: type, serial, send_event, display, window, message_type, format, data
+            var ev = new long[24];
+            ev[0] = 33;
+            ev[4] = long.Parse(Window(name));
+            ev[5] = XInternAtom(x, "WM_PROTOCOLS", false);
+            ev[6] = 32;
+            ev[7] = XInternAtom(x, "WM_DELETE_WINDOW", false);
+            XSendEvent(x, ev[4], false, 0, ev);
+            XCloseDisplay(x);
+        }
+
+        [DllImport("libX11.so.6")] static extern IntPtr XOpenDisplay(string name);
+        [DllImport("libX11.so.6")] static extern long XInternAtom(IntPtr x, string name, bool onlyIfExists);
+        [DllImport("libX11.so.6")] static extern int XSendEvent(IntPtr x, long window, bool propagate, long mask, long[] ev);
+        [DllImport("libX11.so.6")] static extern int XCloseDisplay(IntPtr x);
 
         public void Until(Func<bool> done, int seconds)
         {

@@ -288,6 +288,8 @@ namespace MainApp.Tests
                 Assert.False(d.Exists(@"C:\DTS-CAD\bin\obsolete.dat"));
                 Assert.False(d.Exists(@"C:\DTS-CAD\obsolete_dir"));
                 Assert.Equal("R2", System.IO.File.ReadAllText(d.Entry(@"C:\") + "/DTS-CAD/INTGR/Update/R2.dat"));
+                // the lists' last line break names no folder: the hot fix the module put on the drive stays
+                Assert.True(System.IO.File.Exists(d.Entry(@"C:\") + "/DTS-CAD-VRay/20171120.dat"));
                 Assert.False(d.Exists(@"C:\DTS-CAD\INTGR\Update\DTS-CAD.zip"));
                 Assert.True(d.Exists(@"C:\DTS-CAD\INTGR\Bin\MainApp.mv"));
                 Assert.Equal("R2", d.Read(@"C:\DTS-CAD\INTGR\Update\updline.dat"));
@@ -332,16 +334,41 @@ namespace MainApp.Tests
             }
         }
 
-        [Fact]
-        public void UpdateWithoutItsArchiveReportsTheFailure()
+        [Theory]
+        [InlineData(false)]
+        [InlineData(true)]
+        public void UpdateThatCannotBeAppliedReportsTheFailure(bool archived)
         {
             using (var d = new Drive())
             {
-                d.DeleteServer("16ZRS/R1/DTS-CAD.zip");
+                if (archived)
+                    // a folder stands where the archive's file must be written
+                    System.IO.Directory.CreateDirectory(d.Entry(@"C:\") + "/DTS-CAD/INTGR/Update/R2.dat");
+                else
+                    d.DeleteServer("16ZRS/R1/DTS-CAD.zip");
                 RunUpdate(d);
                 Assert.EndsWith("ActivationApp.exe upd3850\n", d.Records);
                 Assert.True(d.Exists(Log + "error.log"));
+                // without its archive the update touches nothing on the drive
+                Assert.Equal(archived, !d.Exists(@"C:\DTS-CAD\bin\obsolete.dat"));
                 Assert.Equal("R1", d.Read(@"C:\DTS-CAD\INTGR\Update\updline.dat"));
+            }
+        }
+
+        [Fact]
+        public void ClosingTheUpdateDialogStopsTheUpdate()
+        {
+            using (var d = new Drive())
+            {
+                var p = Open(d);
+                d.Click("システムのメンテナンス");
+                d.Window("ダウンロードした更新ファイルの適用を準備しています。");
+                d.Close(Update);
+                d.Click("Yes");
+                Assert.False(p.WaitForExit(10000));
+                Assert.DoesNotContain("ActivationApp", d.Records);
+                Assert.False(d.Exists(@"C:\DTS-CAD\INTGR\Bin\MainApp.mv"));
+                Assert.True(d.Shows(Title));
             }
         }
 
