@@ -533,8 +533,9 @@ namespace WindowsFormsApplication5
                     System.IO.FileStream fs = System.IO.File.OpenRead(URL2X);
                     //画像を読み込む
                     Image imgBase = Image.FromStream(fs);
-                    //PictureBoxのImageにセットする
-                    pictureBox1.Image = imgBase;
+                    //PictureBoxのImageにセットする（ファイルを閉じた後も使えるよう複製する）
+                    pictureBox1.Image = new Bitmap(imgBase);
+                    imgBase.Dispose();
                     //開いたファイルを閉じる
                     fs.Close();
                 }

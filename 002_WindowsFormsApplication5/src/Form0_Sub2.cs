@@ -279,6 +279,8 @@ namespace WindowsFormsApplication5
                         ZipInputStream zis = new ZipInputStream(fs);
 
                         ZipEntry entry;
+                        //読み出しに失敗した場合も圧縮ファイルを閉じる
+                        using (zis)
                         while ((entry = zis.GetNextEntry()) != null)
                         {
                             string dirPath;
@@ -300,6 +302,8 @@ namespace WindowsFormsApplication5
                                         destPath, FileMode.Create, FileAccess.Write);
 
                                     byte[] data = new byte[readSize];
+                                    //書き込みに失敗した場合もファイルを閉じる
+                                    using (streamWriter)
                                     while (true)
                                     {
                                         int size = zis.Read(data, 0, data.Length);
