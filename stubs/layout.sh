@@ -30,7 +30,7 @@ find . -mindepth 1 | sort | while read -r p; do
 done
 # working folder of the master decrypt tool: Mono turns the launcher's C:\DTS-CAD\MASTER\ into this path
 mkdir -p "$D/C:/DTS-CAD/MASTER\\"
-for app in "$top/002_WindowsFormsApplication5/src/bin/Debug/net48/MainApp" "$top/001_WindowsApplication66/src/bin/Debug/net48/ExtendedApp"; do
+for app in "$top/WindowsFormsApplication5/bin/Debug/net48/MainApp" "$top/WindowsApplication66/bin/Debug/net48/ExtendedApp"; do
     name=$(basename "$app")
     cp "$app.exe" "$D/C:\\DTS-CAD\\INTGR\\Bin\\$name.exe"
     cp "$app.exe" "$SERVER/ALL/$name.exe"

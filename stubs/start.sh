@@ -11,7 +11,7 @@ APP=$1
 shift
 PORT=${PORT:-8765}
 DRIVE=${DRIVE:-/tmp/dts-drive}
-[ -f "$top/002_WindowsFormsApplication5/src/bin/Debug/net48/MainApp.exe" ] && [ -f "$top/001_WindowsApplication66/src/bin/Debug/net48/ExtendedApp.exe" ] || dotnet build "$top/DTS-CAD.sln"
+[ -f "$top/WindowsFormsApplication5/bin/Debug/net48/MainApp.exe" ] && [ -f "$top/WindowsApplication66/bin/Debug/net48/ExtendedApp.exe" ] || dotnet build "$top/DTS-CAD.sln"
 "$here/layout.sh" "$DRIVE" "http://127.0.0.1:$PORT/"
 python3 -m http.server "$PORT" --bind 127.0.0.1 --directory "$here/server" 2> "$DRIVE/server.log" &
 server=$!
