@@ -507,15 +507,15 @@ namespace WindowsFormsApplication5
                             // downloaded file is removed.
                             if (v1 < v2)
                             {
-                                Form0_Sub2 Form0_Sub1x = new Form0_Sub2(this);
-                                Form0_Sub1x.Owner = this;
+                                Form0_Sub2 Form0_Sub2x = new Form0_Sub2(this);
+                                Form0_Sub2x.Owner = this;
                                 // The dialog receives three base URLs: the update line folder, the
                                 // product folder, and the server root.
-                                Form0_Sub1x.textBox1.Text = UPDPATH + "/" + vname + SICODE + "/" + UPDLINE + "/";
-                                Form0_Sub1x.textBox2.Text = UPDPATH + "/" + vname + SICODE + "/";
-                                Form0_Sub1x.textBox3.Text = UPDPATH + "/";
-                                Form0_Sub1x.ShowDialog();
-                                Form0_Sub1x.Dispose();
+                                Form0_Sub2x.textBox1.Text = UPDPATH + "/" + vname + SICODE + "/" + UPDLINE + "/";
+                                Form0_Sub2x.textBox2.Text = UPDPATH + "/" + vname + SICODE + "/";
+                                Form0_Sub2x.textBox3.Text = UPDPATH + "/";
+                                Form0_Sub2x.ShowDialog();
+                                Form0_Sub2x.Dispose();
                             }
                             else
                             {
@@ -672,16 +672,16 @@ namespace WindowsFormsApplication5
                                     int v2 = int.Parse(MV2);
                                     if (v1 < v2)
                                     {
-                                        Form0_Sub2 Form0_Sub1x = new Form0_Sub2(this);
-                                        Form0_Sub1x.Owner = this;
-                                        Form0_Sub1x.textBox1.Text = UPDPATH + "/" + vname + SICODE + "/" + UPDLINE + "/";
-                                        Form0_Sub1x.textBox2.Text = UPDPATH + "/" + vname + SICODE + "/";
-                                        Form0_Sub1x.textBox3.Text = UPDPATH + "/";
+                                        Form0_Sub2 Form0_Sub2x = new Form0_Sub2(this);
+                                        Form0_Sub2x.Owner = this;
+                                        Form0_Sub2x.textBox1.Text = UPDPATH + "/" + vname + SICODE + "/" + UPDLINE + "/";
+                                        Form0_Sub2x.textBox2.Text = UPDPATH + "/" + vname + SICODE + "/";
+                                        Form0_Sub2x.textBox3.Text = UPDPATH + "/";
                                         // Marks the dialog as opened after a session rather than
                                         // at startup.
-                                        Form0_Sub1x.textBox4.Text = "1";
-                                        Form0_Sub1x.ShowDialog();
-                                        Form0_Sub1x.Dispose();
+                                        Form0_Sub2x.textBox4.Text = "1";
+                                        Form0_Sub2x.ShowDialog();
+                                        Form0_Sub2x.Dispose();
                                     }
                                     else
                                     {
@@ -739,13 +739,13 @@ namespace WindowsFormsApplication5
         //システムアップデートボタン押下処理
         private void button3_Click(object sender, EventArgs e)
         {
-            Form0_Sub2 Form5x = new Form0_Sub2(this);
-            Form5x.Owner = this;
-            Form5x.textBox1.Text = UPDPATH + "/" + vname + SICODE + "/" + UPDLINE + "/";
-            Form5x.textBox2.Text = UPDPATH + "/" + vname + SICODE + "/";
-            Form5x.textBox3.Text = UPDPATH + "/";
-            Form5x.ShowDialog();
-            Form5x.Dispose();
+            Form0_Sub2 Form0_Sub2x = new Form0_Sub2(this);
+            Form0_Sub2x.Owner = this;
+            Form0_Sub2x.textBox1.Text = UPDPATH + "/" + vname + SICODE + "/" + UPDLINE + "/";
+            Form0_Sub2x.textBox2.Text = UPDPATH + "/" + vname + SICODE + "/";
+            Form0_Sub2x.textBox3.Text = UPDPATH + "/";
+            Form0_Sub2x.ShowDialog();
+            Form0_Sub2x.Dispose();
         }
 
         //説明書ボタン押下処理
