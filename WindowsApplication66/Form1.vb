@@ -56,9 +56,9 @@ Public Class Form1
         Dim rndx As New System.Random
         Dim iflx As Integer = rndx.Next(2)
 
-        If iflx.ToString = "0" Then
+        If iflx = 0 Then
             UPDPATH = SVR0
-        ElseIf iflx.ToString = "1" Then
+        ElseIf iflx = 1 Then
             UPDPATH = SVR1
         End If
 

@@ -302,11 +302,11 @@ namespace WindowsFormsApplication5
                 // Next(2) returns only 0 or 1, so each server is chosen with equal chance and
                 // UPDPATH is always set to one of them.
                 int num = rs.Next(2);
-                if (num.ToString() == "0")
+                if (num == 0)
                 {
                     UPDPATH = SVR0;
                 }
-                else if (num.ToString() == "1")
+                else if (num == 1)
                 {
                     UPDPATH = SVR1;
                 }

@@ -184,7 +184,7 @@ namespace WindowsFormsApplication5
                             richTextBox1.Text = stCSVData1;
                         });
                         //処理回数
-                        int NC1 = int.Parse(richTextBox1.Lines.Length.ToString());
+                        int NC1 = richTextBox1.Lines.Length;
                         for (int i1 = 0; i1 <= NC1 - 1; i1++)
                         {
                             try
@@ -236,7 +236,7 @@ namespace WindowsFormsApplication5
                             richTextBox3.Text = stCSVData3;
                         });
                         //処理回数
-                        int NC3 = int.Parse(richTextBox3.Lines.Length.ToString());
+                        int NC3 = richTextBox3.Lines.Length;
                         for (int i3 = 0; i3 <= NC3 - 1; i3++)
                         {
                             //空行（最終行の改行の後など）はドライブ直下を指すため飛ばす
@@ -405,7 +405,7 @@ namespace WindowsFormsApplication5
                             richTextBox2.Text = stCSVData2;
                         });
                         //処理回数
-                        int NC2 = int.Parse(richTextBox2.Lines.Length.ToString());
+                        int NC2 = richTextBox2.Lines.Length;
                         for (int i2 = 0; i2 <= NC2 - 1; i2++)
                         {
                             try
@@ -457,7 +457,7 @@ namespace WindowsFormsApplication5
                             richTextBox4.Text = stCSVData4;
                         });
                         //処理回数
-                        int NC4 = int.Parse(richTextBox4.Lines.Length.ToString());
+                        int NC4 = richTextBox4.Lines.Length;
                         for (int i4 = 0; i4 <= NC4 - 1; i4++)
                         {
                             //空行（最終行の改行の後など）はドライブ直下を指すため飛ばす
