@@ -752,7 +752,6 @@ Public Class Form1
     '2つの文字列に挟まれた文字列を取り出して呼び出し元へ渡す
     Function GetBetweenStrings(ByVal str1 As String, ByVal str2 As String, ByVal orgStr As String) As String
         '含まれる文字数を求める
-        Dim OcntOrg As Integer = orgStr.Length
         Dim Cnt1 As Integer = str1.Length
         '文字列1の存在する位置を取得
         Dim p As Integer = orgStr.IndexOf(str1)

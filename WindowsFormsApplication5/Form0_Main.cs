@@ -283,10 +283,9 @@ namespace WindowsFormsApplication5
                 // Guards the Insert below, which needs at least two characters.
                 if (MV != null && MV.Length >= 2)
                 {
-                    int dd = MV.Length;
                     // Puts a dot before the last two characters, e.g. MV "123456" gives
                     // "Rel.1234.56".
-                    label2.Text = "Σ-MASTER Ver." + vname + " Rel." + MV.Insert(dd - 2, ".") + "_" + SICODE;
+                    label2.Text = "Σ-MASTER Ver." + vname + " Rel." + MV.Insert(MV.Length - 2, ".") + "_" + SICODE;
                 }
 
                 //updateline.datからラインを取得する

@@ -588,7 +588,7 @@ namespace WindowsFormsApplication5
                                     //アクティベートアプリに拒否を送ります
                                     if (textBox4.Text != "1")
                                     {
-                                        System.Diagnostics.Process pf = System.Diagnostics.Process.Start(DRV + @":\DTS-CAD\INTGR\Bin\ActivationApp.exe", "upd3859");
+                                        System.Diagnostics.Process.Start(DRV + @":\DTS-CAD\INTGR\Bin\ActivationApp.exe", "upd3859");
                                     }
                                     else
                                     {
@@ -615,7 +615,7 @@ namespace WindowsFormsApplication5
 
                         if (textBox4.Text != "1")
                         {
-                            System.Diagnostics.Process pf = System.Diagnostics.Process.Start(DRV + @":\DTS-CAD\INTGR\Bin\ActivationApp.exe", "upd3851");
+                            System.Diagnostics.Process.Start(DRV + @":\DTS-CAD\INTGR\Bin\ActivationApp.exe", "upd3851");
                         }
                         else
                         {
@@ -629,7 +629,7 @@ namespace WindowsFormsApplication5
                     {
                         if (textBox4.Text != "1")
                         {
-                            System.Diagnostics.Process pf = System.Diagnostics.Process.Start(DRV + @":\DTS-CAD\INTGR\Bin\ActivationApp.exe", "upd3850");
+                            System.Diagnostics.Process.Start(DRV + @":\DTS-CAD\INTGR\Bin\ActivationApp.exe", "upd3850");
                         }
                         else
                         {
@@ -646,7 +646,7 @@ namespace WindowsFormsApplication5
                 //エラー発生時（致命的なエラー）
                 if (textBox4.Text != "1")
                 {
-                    System.Diagnostics.Process pf = System.Diagnostics.Process.Start(DRV + @":\DTS-CAD\INTGR\Bin\ActivationApp.exe", "upd3850");
+                    System.Diagnostics.Process.Start(DRV + @":\DTS-CAD\INTGR\Bin\ActivationApp.exe", "upd3850");
                 }
                 else
                 {
