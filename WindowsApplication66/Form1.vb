@@ -790,21 +790,6 @@ Public Class Form1
         For Each childDirInfo As System.IO.DirectoryInfo In dirInfo.GetDirectories()
             RemoveReadonlyAttribute(childDirInfo)
         Next
-        For Each childDirInfo As System.IO.DirectoryInfo In dirInfo.GetDirectories()
-            RemoveReadonlyAttribute(childDirInfo)
-        Next
-        For Each childDirInfo As System.IO.DirectoryInfo In dirInfo.GetDirectories()
-            RemoveReadonlyAttribute(childDirInfo)
-        Next
-        For Each childDirInfo As System.IO.DirectoryInfo In dirInfo.GetDirectories()
-            RemoveReadonlyAttribute(childDirInfo)
-        Next
-        For Each childDirInfo As System.IO.DirectoryInfo In dirInfo.GetDirectories()
-            RemoveReadonlyAttribute(childDirInfo)
-        Next
-        For Each childDirInfo As System.IO.DirectoryInfo In dirInfo.GetDirectories()
-            RemoveReadonlyAttribute(childDirInfo)
-        Next
     End Sub
 
 End Class
